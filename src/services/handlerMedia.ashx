@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="handlerMedia.ashx.vb" Class="DrataVik.Prospect.handlerMedia" %>

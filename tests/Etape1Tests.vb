@@ -25,3 +25,41 @@ Public Class Etape1Tests
         Assert.Equal("Annie", page.Field("Pre"))
     End Sub
 End Class
+
+Public Class Etape1BranchTests
+    Public Sub New()
+        Reset()
+    End Sub
+
+    <Fact>
+    Public Sub RefusedIdentityStaysWithTheMessage()
+        Dim page = Open(Links("101")).Submit(New Dictionary(Of String, String) From {{"Nom", ""}})
+        Assert.Contains("etape1.aspx", page.Url)
+        Assert.Contains("DI.error.read([{FieldName:""Nom"",Description:""Le nom est obligatoire.""}]", page.Html)
+        Assert.Equal("Durand", Scalar("SELECT Nom FROM ProEle WHERE ProEle = 1001"))
+    End Sub
+
+    <Fact>
+    Public Sub LockedRequestSavesNothingAndLinksToStep2()
+        Dim page = Open(Links("103"))
+        Assert.Contains("La demande d'inscription est verrouillée", page.Html)
+        Assert.Matches("id=""ctl00_ContentPlaceHolder1_Nom""[^>]*disabled", page.Html)
+        Assert.DoesNotContain("type=""submit""", page.Html)
+
+        Dim posted = page.Submit(New Dictionary(Of String, String) From {{"ctl00$ContentPlaceHolder1$Nom", "Autre"}})
+        Assert.Equal("Bernard", Scalar("SELECT Nom FROM ProEle WHERE ProEle = 1003"))
+        Assert.Contains("etape2.aspx", posted.Url)
+
+        Dim etape2 = Open(page.Link("etape2.aspx"))
+        Assert.Contains("<span class=""badge badge-info"">2</span>", etape2.Html)
+        Assert.Contains("CAP Petite enfance", etape2.Html)
+
+        Assert.Contains("Vous êtes en mode lecture", Open(Links("101 mode=1")).Html)
+    End Sub
+
+    <Fact>
+    Public Sub AbroadProspectSeesTheAdvisorPhoneWithTheCountryCode()
+        Assert.Contains("icon-map-marker""></i>0033145678901</p>", Open(Links("102")).Html)
+        Assert.Contains("icon-map-marker""></i>0145678901</p>", Open(Links("101")).Html)
+    End Sub
+End Class

@@ -103,9 +103,9 @@ Public Class etape4
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi2.PostedFile, 2)
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi3.PostedFile, 3)
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi6.PostedFile, 6)
-                                                    validate = DoControlFile(Me.PieJoi7.PostedFile, 7)
-                                                    validate = DoControlFile(Me.PieJoi8.PostedFile, 8)
-                                                    validate = DoControlFile(Me.PieJoi9.PostedFile, 9)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi7.PostedFile, 7)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi8.PostedFile, 8)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi9.PostedFile, 9)
 
                                                     If Not validate.Is Then validate.Messages.Add(New Validate.Message With {.FieldName = "PieJoiErr", .Description = ""})
 
@@ -117,9 +117,9 @@ Public Class etape4
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi5.PostedFile, 5)
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi6.PostedFile, 6)
                                                     If validate.Is Then validate = DoControlFile(Me.PieJoi7.PostedFile, 7)
-                                                    validate = DoControlFile(Me.PieJoi8.PostedFile, 8)
-                                                    validate = DoControlFile(Me.PieJoi9.PostedFile, 9)
-                                                    validate = DoControlFile(Me.PieJoi10.PostedFile, 10)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi8.PostedFile, 8)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi9.PostedFile, 9)
+                                                    If validate.Is Then validate = DoControlFile(Me.PieJoi10.PostedFile, 10)
                                                     If Not validate.Is Then validate.Messages.Add(New Validate.Message With {.FieldName = "PieJoiErr", .Description = ""})
                                             End Select
 

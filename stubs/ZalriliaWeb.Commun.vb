@@ -2,8 +2,10 @@
 ' locations, the cached school, the questionnaire link, the prospect's summary and mails, and
 ' the mailer over System.Net.Mail.
 Imports System.Collections.Specialized
+Imports System.Configuration
 Imports System.IO
 Imports System.Net
+Imports System.Net.Configuration
 Imports System.Net.Mail
 Imports System.Text
 Imports System.Web
@@ -177,6 +179,12 @@ Namespace ZalriliaWeb.Commun.Modules
                     Next
                     If Not String.IsNullOrEmpty(attachment) Then message.Attachments.Add(New Attachment(attachment))
                     Using client = If(String.IsNullOrEmpty(Server), New SmtpClient(), New SmtpClient(Server) With {.Credentials = New NetworkCredential(User, Mdp)})
+                        ' Mono's SmtpClient reads no delivery method from the configuration: it is set here.
+                        Dim configured = TryCast(ConfigurationManager.GetSection("system.net/mailSettings/smtp"), SmtpSection)
+                        If String.IsNullOrEmpty(Server) AndAlso configured IsNot Nothing Then
+                            client.DeliveryMethod = configured.DeliveryMethod
+                            client.PickupDirectoryLocation = configured.SpecifiedPickupDirectory.PickupDirectoryLocation
+                        End If
                         client.Send(message)
                     End Using
                 End Using

@@ -45,7 +45,10 @@ Public Module Site
     End Function
 
     Public Function SentMails() As String()
-        Return If(Directory.Exists(MailFolder), Directory.GetFiles(MailFolder, "*.eml").Select(Function(f) File.ReadAllText(f)).ToArray(), New String() {})
+        If Not Directory.Exists(MailFolder) Then Return New String() {}
+        ' The headers, then the body decoded from its Base64 transfer encoding.
+        Return Directory.GetFiles(MailFolder, "*.eml").Select(Function(f) Regex.Split(File.ReadAllText(f), "\r?\n\r?\n", RegexOptions.None)).Select(
+            Function(p) p(0) & vbLf & Text.Encoding.UTF8.GetString(Convert.FromBase64String(p(1)))).ToArray()
     End Function
 
     Public Function Open(url As String) As Page
@@ -106,7 +109,7 @@ Public Module Site
             Dim values = Fields()
             Dim action = HttpUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""").Groups(1).Value)
             For Each change In If(changes, New Dictionary(Of String, String))
-                Dim key = If(values.Keys.FirstOrDefault(Function(k) k.EndsWith("$" & change.Key)), change.Key)
+                Dim key = If(Regex.Matches(Html, "name=""([^""]*\$" & Regex.Escape(change.Key) & ")""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).FirstOrDefault(), change.Key)
                 If change.Value Is Nothing Then values.Remove(key) Else values(key) = change.Value
             Next
             Dim content As HttpContent

@@ -101,10 +101,12 @@ Namespace ZalriLiaWeb.DAL.Repository
                 "WHERE c.ProConEns = @proConEns", New With {proConEns})
         End Function
 
+        ''' <summary>The school's payment modes, the same for every request.</summary>
         Public Function Prospect_ModReg_GetList(proConEns As Integer) As List(Of Prospect_ModReg_GetListResult)
             Return Rows(Of Prospect_ModReg_GetListResult)("SELECT * FROM ModReg")
         End Function
 
+        ''' <summary>The school's due days, the same for every request.</summary>
         Public Function Conseiller_ProConEnsJouEch_GetList(proConEns As Integer) As List(Of Conseiller_ProConEnsJouEch_GetListResult)
             Return Rows(Of Conseiller_ProConEnsJouEch_GetListResult)("SELECT * FROM JouEch ORDER BY JouEch")
         End Function

@@ -123,15 +123,9 @@ Namespace ZalriliaWeb.Commun.Modules
             mInfo = info
         End Sub
 
-        ''' <summary>Sends Modele (or, for typMod above 0, the stored template of that type), its
-        ''' values replaced, with the summary after it when withRecap.</summary>
+        ''' <summary>Sends Modele, its values replaced, with the summary after it when withRecap;
+        ''' typMod is not used by this stand-in.</summary>
         Public Function SendMail(typMod As Integer, from As String, [to] As String, withRecap As Boolean, values As Dictionary(Of String, String)) As Boolean
-            If typMod > 0 Then
-                Using repository As New RepositoryDAO(mManager.StringConnection)
-                    Dim stored = repository.Admin_ModEma_GetSingleByTypMod(typMod)
-                    Modele = New ModEma With {.TypMod = typMod, .Tit = stored.Tit, .Des = stored.Tit, .Obs = stored.Obs}
-                End Using
-            End If
             Dim body As New StringBuilder(Modele.Obs)
             For Each value In values
                 body.Replace(value.Key, value.Value)

@@ -111,13 +111,13 @@ Namespace ZalriLiaWeb.DAL.Repository
             Return Rows(Of Conseiller_ProConEnsJouEch_GetListResult)("SELECT * FROM JouEch ORDER BY JouEch")
         End Function
 
-        ''' <summary>The formulas of one mode; Act marks the request's chosen one, and each row
+        ''' <summary>The formulas of one mode (all, or only forFin); Act marks the request's chosen one, and each row
         ''' carries the request's stored due day and payment modes.</summary>
         Public Function Conseiller_ProConEnsForFin_GetList(proConEns As Integer, forFin As Object, mode As Integer) As List(Of Conseiller_ProConEnsForFin_GetListResult)
             Return Rows(Of Conseiller_ProConEnsForFin_GetListResult)(
                 "SELECT f.*, CASE WHEN CAST(f.ForFin AS TEXT) = c.ForFin THEN 'O' ELSE 'N' END AS Act, c.JouEch, c.ModRegAco, c.ModRegMen " &
                 "FROM ProConEnsForFin f JOIN ProConEns c ON c.ProConEns = f.ProConEns " &
-                "WHERE f.ProConEns = @proConEns AND f.Mode = @mode ORDER BY f.ForFin", New With {proConEns, mode})
+                "WHERE f.ProConEns = @proConEns AND f.Mode = @mode AND (@forFin IS NULL OR f.ForFin = @forFin) ORDER BY f.ForFin", New With {proConEns, forFin, mode})
         End Function
 
         Public Function Conseiller_ProFin_GetList(proConEns As Integer) As List(Of Conseiller_ProFin_GetListResult)

@@ -48,7 +48,7 @@ Public Class etape2
 
                             'Ajout de tous les options possibles checkés
 
-                            Dim colOptions = Request.Form.AllKeys.Where(Function(o) o.StartsWith(oProUniFmtSelectedToSave.Fmt))
+                            Dim colOptions = Request.Form.AllKeys.Where(Function(o) o.StartsWith(oProUniFmtSelectedToSave.Fmt & "|"))
 
                             If Not colOptions Is Nothing AndAlso colOptions.Count > 0 Then
                                 For Each opt In colOptions

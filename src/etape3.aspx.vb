@@ -49,11 +49,17 @@ Public Class etape3
                                 MemoForFin = tabForFin(0)
                             End If
                         End If
+                        Dim nomMen As Integer
+                        If Not String.IsNullOrWhiteSpace(MemoForFin) AndAlso MemoForFin.Contains("-") Then
+                            ' A formula is saved as its ForFin and its NomMen.
+                            nomMen = CInt(MemoForFin.Split("-"c)(1))
+                            MemoForFin = MemoForFin.Split("-"c)(0)
+                        End If
                         Dim valeurJouEch As Integer
                         ' An empty or non-numeric day selection leaves 0, which is saved as the
                         ' due day.
                         Integer.TryParse(JouEch.SelectedValue, valeurJouEch)
-                        itemProConEns = New ProConEns With {.ProConEns = Me.ProConEns, .ForFin = MemoForFin, .ModRegAco = ModRegAco.SelectedValue,
+                        itemProConEns = New ProConEns With {.ProConEns = Me.ProConEns, .ForFin = MemoForFin, .NomMen = nomMen, .ModRegAco = ModRegAco.SelectedValue,
                            .ModRegMen = ModRegMen.SelectedValue, .JouEch = CByte(valeurJouEch), .IsControlForFin = True}
                         valid = dao.Update(itemProConEns)
                         If valid.Is Then
@@ -67,6 +73,9 @@ Public Class etape3
                         ' verified. Other postbacks keep their items from view state.
                         list = dao.Prospect_ModReg_GetList(Me.ProConEns)
                         listJouEch = dao.Conseiller_ProConEnsJouEch_GetList(Me.ProConEns)
+                        ModRegAco.Items.Clear()
+                        ModRegMen.Items.Clear()
+                        JouEch.Items.Clear()
                         ' The placeholder has an empty value and takes index 0.
                         ModRegAco.Items.Add(New ListItem() With {.Value = "", .Text = "Sélectionnez"})
                         ModRegMen.Items.Add(New ListItem() With {.Value = "", .Text = "Sélectionnez"})
@@ -105,8 +114,6 @@ Public Class etape3
                         Me.CurrentManager.Script.Append(" DI.error.read(" & valid.ReadMessages() & ",'Nous avons détecté des erreurs...');")
                     End If
 
-                    ' This branch returns early, so the Enabled lines at the end of the method do
-                    ' not run for franchise financing.
                     If Me.Prospect.FraFin <> "N" Then
                         Dim listProFin = dao.Conseiller_ProFin_GetList(ProConEns)
                         If listProFin.Count > 0 Then
@@ -114,7 +121,6 @@ Public Class etape3
                         End If
                         Me.ListFranFinance.DataSource = listProFin.ToList()
                         Me.ListFranFinance.DataBind()
-                        Return
 
                     Else
 

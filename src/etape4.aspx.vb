@@ -197,8 +197,10 @@ Public Class etape4
                                                         Next
                                                     End Using
                                                     validate.Messages.Add(New Validate.Message With {.FieldName = "Probleme", .Description = ""})
+                                                    validate.Is = False
                                                 Case Else
                                                     validate.Messages.Add(New Validate.Message With {.FieldName = "Probleme", .Description = ""})
+                                                    validate.Is = False
                                             End Select
                                         End If
                                     End If
@@ -240,6 +242,7 @@ Public Class etape4
         Using im As New FilesManager(CurrentManager.RessourcePath, CurrentManager.Themes.Name)
             fs = New StreamReader(im.GetUrlForSaving(Fw5_Sys.Files.FileManager.EFolderEnvironnement.Physique, "Modeles\DI", "Modele.html"))
             template.Append(fs.ReadToEnd())
+            fs.Close()
         End Using
         Using mailer As New Modules.Mailer
             'Marketing
@@ -315,7 +318,7 @@ Public Class etape4
 
                     messageEma.Append("<h3>Confirmation de demande d'inscription</h3><strong>Référence :</strong><br/>Prospect N° " & email.ProEle & "<br/>N°Dossier : " & ProConEns.ToString & "<br/>Nom : " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim() & "<br/>Email : " & email.Ema)
 
-                    mailer.Create(TelCon.Ema.Trim(), "NoReply@ecole.example", "Confirmation de demande d'inscription du prospect N° " & email.ProEle & " - " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim(), messageEma.ToString, "")
+                    mailer.Create(MailTo, "NoReply@ecole.example", "Confirmation de demande d'inscription du prospect N° " & email.ProEle & " - " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim(), messageEma.ToString, "")
                 Else
                     Return 3
                 End If

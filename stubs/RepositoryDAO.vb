@@ -177,14 +177,9 @@ Namespace ZalriLiaWeb.DAL.Repository
             Return New Validate With {.Is = True}
         End Function
 
-        ''' <summary>Saves the payment choices. A ForFin "ForFin-NomMen" (a formula) is stored as
-        ''' both parts; with IsControlForFin an empty ForFin is refused.</summary>
+        ''' <summary>Saves the payment choices; with IsControlForFin an empty ForFin is refused.</summary>
         Public Function Update(item As ProConEns) As Validate
             If item.IsControlForFin AndAlso String.IsNullOrWhiteSpace(item.ForFin) Then Return Refuse("formule", "Veuillez choisir une formule de financement.")
-            If item.ForFin.Contains("-") Then
-                item.NomMen = CInt(item.ForFin.Split("-"c)(1))
-                item.ForFin = item.ForFin.Split("-"c)(0)
-            End If
             mConnection.Execute("UPDATE ProConEns SET ForFin = @ForFin, NomMen = CASE WHEN @NomMen > 0 THEN @NomMen ELSE NomMen END, " &
                 "ModRegAco = @ModRegAco, ModRegMen = @ModRegMen, JouEch = @JouEch WHERE ProConEns = @ProConEns", item)
             Reach("ProConEns = @ProConEns", 4, item)

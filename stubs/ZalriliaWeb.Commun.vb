@@ -132,7 +132,7 @@ Namespace ZalriliaWeb.Commun.Modules
             Next
             If withRecap Then body.Append(Recapitulatif(EFormatProspect.Html))
             Using mailer As New Mailer
-                Return mailer.Create(from, [to], Modele.Tit, body.ToString, "")
+                Return mailer.Create([to], from, Modele.Tit, body.ToString, "")
             End Using
         End Function
 
@@ -165,7 +165,7 @@ Namespace ZalriliaWeb.Commun.Modules
 
         ''' <summary>Sends an HTML mail; without Server, through the delivery set in Web.config.
         ''' False when sending fails.</summary>
-        Public Function Create(from As String, [to] As String, subject As String, htmlBody As String, attachment As String) As Boolean
+        Public Function Create([to] As String, from As String, subject As String, htmlBody As String, attachment As String) As Boolean
             Try
                 Using message As New MailMessage(from, [to], subject, htmlBody) With {.IsBodyHtml = True}
                     For Each key As String In Headers

@@ -25,6 +25,14 @@ Public Class Etape2Tests
     End Sub
 
     <Fact>
+    Public Sub KeepsOnlyTheOptionsOfTheChosenCourse()
+        Execute("INSERT INTO ProConEnsFmt VALUES (101, 'CAP', '', 'F', 'CAP Cuisine', 1500)")
+        Dim page = GoToStep("101", 2).Submit(New Dictionary(Of String, String) From {{"Fmt", "CAP"}, {"CAPPET|OPTSEC", "OPTSEC"}})
+        Assert.Contains("etape3.aspx", page.Url)
+        Assert.Equal("CAP|", Scalar("SELECT group_concat(Fmt || '|' || UniFmt) FROM ProUniFmt WHERE ProConEns = 101"))
+    End Sub
+
+    <Fact>
     Public Sub LockedRequestShowsTheStoredChoiceDisabled()
         Dim page = Open(Open(Links("103")).Link("etape2.aspx"))
         Assert.Matches("<select[^>]*disabled[^>]*Fmt|<select[^>]*Fmt[^>]*disabled", page.Html)

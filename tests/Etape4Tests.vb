@@ -48,11 +48,11 @@ Public Class Etape4Tests
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ProEleEma WHERE ProEle = 1001"))
         Dim mails = SentMails()
         Assert.Equal(2, mails.Length)
-        Dim confirmation = Assert.Single(mails, Function(m) m.Contains("From: anne.durand@mail.example") AndAlso m.Contains("To: claire.martin@ecole.example"))
+        Dim confirmation = Assert.Single(mails, Function(m) m.Contains("From: claire.martin@ecole.example") AndAlso m.Contains("To: anne.durand@mail.example"))
         Assert.Contains("<p>Mme Durand Anne,</p>", confirmation)
         Assert.Contains("Votre conseiller vous recontactera.<br/><table class=""table recapitulatif"">", confirmation)
         Assert.Contains("Ecole DrataVik - 12 rue des Ecoles", confirmation)
-        Assert.Single(mails, Function(m) m.Contains("To: NoReply@ecole.example"))
+        Assert.Single(mails, Function(m) m.Contains("From: NoReply@ecole.example") AndAlso m.Contains("To: claire.martin@ecole.example"))
 
         page = Open(etape5.Link("etape4.aspx"))
         Assert.Contains("La demande d'inscription est envoyée.", page.Html)
@@ -60,6 +60,14 @@ Public Class Etape4Tests
         Assert.Matches("id=""ctl00_ContentPlaceHolder1_AutCer""[^>]*disabled", page.Html)
         page.Submit(Sent, Files("autre.pdf"))
         Assert.Equal(2, SentMails().Length)
+    End Sub
+
+    <Fact>
+    Public Sub AdvisorWithoutEmailIsNotifiedThroughTheSchool()
+        Execute("UPDATE TelCon SET Ema = '' WHERE TelCon = 'TC01'")
+        Dim etape5 = Etape4("101").Submit(Sent, Files("releve.pdf"))
+        Assert.Contains("etape5.aspx", etape5.Url)
+        Assert.Single(SentMails(), Function(m) m.Contains("From: NoReply@ecole.example") AndAlso m.Contains("To: contact@ecole.example"))
     End Sub
 
     <Fact>

@@ -18,7 +18,7 @@ Public Class etape2
         val.Is = True
 
         Dim strFmtOk As String = String.Empty
-        Dim _listFmtOk As New List(Of String)
+        Dim listFmtOk As New List(Of String)
 
         Dim oProUniFmtSelectedToSave As ProUniFmt = Nothing
 
@@ -80,7 +80,7 @@ Public Class etape2
                             strFmtOk = oProUniFmtSelectedToSave.Fmt.Trim
 
                             If Not fmtOk Is Nothing AndAlso fmtOk.Count > 0 Then
-                                _listFmtOk.AddRange(fmtOk.Select(Function(o) o.Fmt.Trim & "|" & o.UniFmt.Trim).ToList)
+                                listFmtOk.AddRange(fmtOk.Select(Function(o) o.Fmt.Trim & "|" & o.UniFmt.Trim).ToList)
                             End If
 
                             ' IndexOf returns -1 when the value is not among the items.
@@ -90,13 +90,13 @@ Public Class etape2
 
                             If Not fmtOk Is Nothing AndAlso fmtOk.Count > 0 Then
                                 strFmtOk = fmtOk.FirstOrDefault.Fmt.Trim
-                                _listFmtOk.AddRange(fmtOk.Select(Function(o) o.Fmt.Trim & "|" & o.UniFmt.Trim).ToList)
+                                listFmtOk.AddRange(fmtOk.Select(Function(o) o.Fmt.Trim & "|" & o.UniFmt.Trim).ToList)
                                 Fmt.SelectedIndex = Fmt.Items.IndexOf(Fmt.Items.FindByValue(strFmtOk))
                             End If
 
                         End If
 
-                        RenderOptions(options.Where(Function(t) t.FmtUniFmt = "UF").ToList, strFmtOk, _listFmtOk)
+                        RenderOptions(options.Where(Function(t) t.FmtUniFmt = "UF").ToList, strFmtOk, listFmtOk)
 
                     End Using
                 End If

@@ -166,7 +166,7 @@ Public Class etape4
                                             Select Case rp.Prospect_ProConEns_Validate(ProConEns, Fw5_Sys.Defaut.Formatage.BooleanToSql(Me.AutRec.Checked), lstFiles(0).FileNamePhy, lstFiles(1).FileNamePhy, lstFiles(2).FileNamePhy, lstFiles(3).FileNamePhy, lstFiles(4).FileNamePhy, lstFiles(5).FileNamePhy, lstFiles(6).FileNamePhy, lstFiles(7).FileNamePhy, lstFiles(8).FileNamePhy, lstFiles(9).FileNamePhy, lstFiles(0).FileName, lstFiles(1).FileName, lstFiles(2).FileName, lstFiles(3).FileName, lstFiles(4).FileName, lstFiles(5).FileName, lstFiles(6).FileName, lstFiles(7).FileName, lstFiles(8).FileName, lstFiles(9).FileName)
 
                                                 Case 1
-                                                    Dim error4 As Integer
+                                                    Dim errorCode As Integer
                                                     If Me.Prospect.FraFin = "O"c Then
 
                                                         Dim prg = rp.Admin_ParGen_GetSingle
@@ -181,9 +181,9 @@ Public Class etape4
                                                             End Using
                                                         End If
                                                     Else
-                                                        error4 = SendToConfirm(rp)
+                                                        errorCode = SendToConfirm(rp)
                                                     End If
-                                                    Response.Redirect("etape5.aspx?v=" & CurrentManager.EncryptUrlParams("y=" & ProConEns & "&x=" & Ele.ToString & "&e5=1&t=" & TelCon.TelCon & "&err=" & error4.ToString & "&mode=" & UrlParams("mode"), True), True)
+                                                    Response.Redirect("etape5.aspx?v=" & CurrentManager.EncryptUrlParams("y=" & ProConEns & "&x=" & Ele.ToString & "&e5=1&t=" & TelCon.TelCon & "&err=" & errorCode.ToString & "&mode=" & UrlParams("mode"), True), True)
                                                 Case -1
                                                     Using im As New FilesManager(CurrentManager.RessourcePath, CurrentManager.Themes.Name)
                                                         For Each file In lstFiles
@@ -269,16 +269,16 @@ Public Class etape4
 
             Using mainCtrl As New Modules.Prospect(CurrentManager, Prospect)
 
-                Dim modeEmaMode As Admin_ModEma_GetSingleByTypModResult
+                Dim modeleEma As Admin_ModEma_GetSingleByTypModResult
                 If AutRec.Checked Then
-                    modeEmaMode = rp.Admin_ModEma_GetSingleByTypMod(4)
+                    modeleEma = rp.Admin_ModEma_GetSingleByTypMod(4)
                 Else
-                    modeEmaMode = rp.Admin_ModEma_GetSingleByTypMod(3)
+                    modeleEma = rp.Admin_ModEma_GetSingleByTypMod(3)
                 End If
 
                 With template
-                    If Not modeEmaMode Is Nothing Then
-                        .Replace("@Mail", modeEmaMode.Obs & "<br/>" & mainCtrl.Recapitulatif(Modules.Prospect.EFormatProspect.Html))
+                    If Not modeleEma Is Nothing Then
+                        .Replace("@Mail", modeleEma.Obs & "<br/>" & mainCtrl.Recapitulatif(Modules.Prospect.EFormatProspect.Html))
                     Else
                         .Replace("@Mail", mainCtrl.Recapitulatif(Modules.Prospect.EFormatProspect.Html))
                     End If
@@ -301,24 +301,24 @@ Public Class etape4
                 email.Obs = template.ToString
             End Using
 
-            Dim MailFrom As String = String.Empty
+            Dim MailTo As String = String.Empty
             If CBool(ConfigurationManager.AppSettings("IsDebug")) Then
-                MailFrom = ConfigurationManager.AppSettings("MailDebug")
+                MailTo = ConfigurationManager.AppSettings("MailDebug")
             Else
-                MailFrom = email.Ema
+                MailTo = email.Ema
             End If
 
-            Dim MailTo As String = EcoleCurrent.Email
+            Dim MailFrom As String = EcoleCurrent.Email
 
-            If Not String.IsNullOrWhiteSpace(TelCon.Ema) Then MailTo = TelCon.Ema.Trim()
+            If Not String.IsNullOrWhiteSpace(TelCon.Ema) Then MailFrom = TelCon.Ema.Trim()
 
-            If mailer.Create(MailFrom, MailTo, email.Des, email.Obs, "") Then
+            If mailer.Create(MailTo, MailFrom, email.Des, email.Obs, "") Then
                 Dim validate = rp.Create(email)
                 If validate.Is Then
 
                     messageEma.Append("<h3>Confirmation de demande d'inscription</h3><strong>Référence :</strong><br/>Prospect N° " & email.ProEle & "<br/>N°Dossier : " & ProConEns.ToString & "<br/>Nom : " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim() & "<br/>Email : " & email.Ema)
 
-                    mailer.Create(MailTo, "NoReply@ecole.example", "Confirmation de demande d'inscription du prospect N° " & email.ProEle & " - " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim(), messageEma.ToString, "")
+                    mailer.Create(MailFrom, "NoReply@ecole.example", "Confirmation de demande d'inscription du prospect N° " & email.ProEle & " - " & Prospect.Nom.Trim() & " " & Prospect.Pre.Trim(), messageEma.ToString, "")
                 Else
                     Return 3
                 End If
@@ -330,11 +330,11 @@ Public Class etape4
     End Function
 
 
-    Private Function DoControlFile(pieJie As System.Web.HttpPostedFile, index As Integer) As Validate
+    Private Function DoControlFile(pieJoi As System.Web.HttpPostedFile, index As Integer) As Validate
         Dim validate As New Validate()
-        If pieJie Is Nothing Then Return validate
-        If String.IsNullOrWhiteSpace(pieJie.FileName) Then Return validate
-        Dim taille As Long = pieJie.ContentLength
+        If pieJoi Is Nothing Then Return validate
+        If String.IsNullOrWhiteSpace(pieJoi.FileName) Then Return validate
+        Dim taille As Long = pieJoi.ContentLength
         If taille > 2500000 Then
             validate.Is = False
             validate.Messages.Add(New Validate.Message With {.FieldName = "PieJoi" & index.ToString(), .Description = "Le poids max est dépassé."})

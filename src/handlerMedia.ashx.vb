@@ -41,14 +41,14 @@ Public Class handlerMedia
             If mParams.ContainsKey("frafin") Then
 
                 ' ProConEns must be present and convert to an integer, or this line throws.
-                Dim idProConEle As Integer = mParams("ProConEns")
-                Dim iMonProFin As Integer
+                Dim idProConEns As Integer = mParams("ProConEns")
+                Dim iTopProFin As Integer
 
                 ' Clearing the path keeps the file named by f from replacing the generated quote.
                 FilePath = ""
 
                 Using oRepository As New RepositoryDAO(mManagerCurrent.StringConnection)
-                    Dim info As Prospect_InformationResult = oRepository.Prospect_Information(idProConEle)
+                    Dim info As Prospect_InformationResult = oRepository.Prospect_Information(idProConEns)
 
                     Using oPdfManager As New PdfManager
 
@@ -58,21 +58,21 @@ Public Class handlerMedia
                         oPdfManager.Params.Add("TelConNom", info.TelConNom)
                         oPdfManager.Params.Add("TelConAdr", "Tel:" & info.TelConTel1 & vbNewLine & "@:" & info.TelConEma)
                         oPdfManager.Params.Add("Reference", "TC:" & info.TelCon & "-" & _
-                                                            "DI:" & idProConEle.ToString & "-" & _
+                                                            "DI:" & idProConEns.ToString & "-" & _
                                                             "Ele :" & info.ProEle & "-" & Date.Now.ToShortDateString)
 
-                        Dim lConseiller_ProFin_GetListResults As List(Of Conseiller_ProFin_GetListResult) = oRepository.Conseiller_ProFin_GetList(idProConEle)
+                        Dim lConseiller_ProFin_GetListResults As List(Of Conseiller_ProFin_GetListResult) = oRepository.Conseiller_ProFin_GetList(idProConEns)
                         Dim Appor As String = ""
                         ' Rows are taken highest ProFin first, and the loop stops at the first
                         ' lower value. Only rows sharing the top ProFin fill the quote: for ProFin
                         ' 12, 12, 7 the first two are used.
                         For Each cpf As Conseiller_ProFin_GetListResult In lConseiller_ProFin_GetListResults.OrderByDescending(Function(t) t.ProFin)
 
-                            If (iMonProFin = 0) Then
-                                iMonProFin = cpf.ProFin
+                            If (iTopProFin = 0) Then
+                                iTopProFin = cpf.ProFin
                             End If
 
-                            If (iMonProFin <> cpf.ProFin) Then
+                            If (iTopProFin <> cpf.ProFin) Then
                                 Exit For
                             End If
 

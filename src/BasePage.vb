@@ -21,8 +21,6 @@ Imports System.Xml
 Public Class BasePage
     Inherits Page
 
-    Private _ContexteDAO As RepositoryDAO
-    Private mvarSessionEleve As Eleve_Session_GetSingleResult
     Private mvarParamsUrl As Dictionary(Of String, String)
     Private mvarEcoleCurrent As Ecole
     Private mStatutDI As StatutDI
@@ -158,12 +156,11 @@ Public Class BasePage
         Dim result As New StringBuilder()
         Dim checked As String = "success"
         Dim validate As String = "validate"
-        Dim vide As String = String.Empty
         Dim item As String = "<a href=""{4}""><span class=""brand etape {0}""><span class=""badge {1}"">{2}</span>{3}</span></a>"
         Dim linkReadOnly As String = String.Empty
         ' This call also sets ReadOnlyLink and ReturnLink for the current step, whatever the
         ' status.
-        Dim linkBefore As String = CreateLinkReadOnly(etape)
+        CreateLinkReadOnly(etape)
 
         result.Append("<div class=""navbar etape"">")
         result.Append("     <div class=""navbar-inner"">")
@@ -260,7 +257,7 @@ Public Class BasePage
 
         For Each node As XmlNode In xml.DocumentElement.ChildNodes
             Select Case node.Name
-                Case "EtaDI" : result.EtaDI = CInt(CStr(node.InnerText))
+                Case "EtaDI" : result.EtaDI = CInt(node.InnerText)
                 Case "EtaVer"
                     ' Mode "1" forces the locked flag on, whatever the stored value.
                     If UrlParams.ContainsKey("mode") Then

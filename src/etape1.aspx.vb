@@ -211,7 +211,7 @@ Public Class etape1
             .SitPro = SitPro.SelectedValue
             .SitInd = SitInd.SelectedValue
             ' A non-numeric or empty value leaves NomEnf at 0.
-            Dim strNomEnfTmp = NomEnf.Value : Integer.TryParse(strNomEnfTmp, .NomEnf)
+            Integer.TryParse(NomEnf.Value, .NomEnf)
             ' Every save through this page sets StaAdr to 1.
             .StaAdr = 1
         End With

@@ -25,7 +25,7 @@ Public Class etape4
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim validate As New Validate With {.Is = True}
-        Dim lstFileTypes As String() = {"application/pdf", "application/zip", "application/vnd.ms-excel", "application/msword", "application/x-zip-compressed", "image/jpeg", "image/png", "image/gif", "image/jpeg"}
+        Dim lstFileTypes As String() = {"application/pdf", "application/zip", "application/vnd.ms-excel", "application/msword", "application/x-zip-compressed", "image/jpeg", "image/png", "image/gif"}
         Dim lstFileExtensions As String() = {".pdf", ".zip", ".xls", ".doc", ".jpg", ".jpeg", ".png", ".gif"}
         Dim lstFiles As New List(Of FileDes)
 
@@ -167,7 +167,7 @@ Public Class etape4
 
                                                 Case 1
                                                     Dim errorCode As Integer
-                                                    If Me.Prospect.FraFin = "O"c Then
+                                                    If Me.Prospect.FraFin = "O" Then
 
                                                         Dim prg = rp.Admin_ParGen_GetSingle
                                                         Dim sujetEma = "FRANFINANCE : Pièces jointes envoyés - prospect N° (" & Me.Prospect.ProEle & ") - " & Me.Prospect.Nom
@@ -212,8 +212,8 @@ Public Class etape4
                             End If
                         End If
 
-                        Me.AutCer.Disabled = If(Statut.EtaVer OrElse Statut.EtaVal, True, False)
-                        Me.AutRec.Disabled = If(Statut.EtaVer OrElse Statut.EtaVal, True, False)
+                        Me.AutCer.Disabled = Statut.EtaVer OrElse Statut.EtaVal
+                        Me.AutRec.Disabled = Statut.EtaVer OrElse Statut.EtaVal
                         If Statut.EtaDI > 4 Then Me.AutCer.Checked = True
 
                         Me.AutRec.Checked = Fw5_Sys.Defaut.Formatage.BooleanFromSql(Me.Prospect.AutRec)

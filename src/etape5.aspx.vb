@@ -10,7 +10,6 @@ Public Class etape5
     Public Property LinkPaiement As String = String.Empty
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim idProConEns, idEle As Integer
-        Dim bPdf As Byte() = Nothing
 
         If UrlParams IsNot Nothing Then
             ' The step loads only when y, x and e5 are present, both ids parse and y is positive;
